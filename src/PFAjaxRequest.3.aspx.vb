@@ -191,7 +191,7 @@ NonDisc:
                     End If
 
                 End If
-                sb.AppendLine("<td style='white-space:initial;'>" & Age & " / " & oGen.GetGender(drFeed("Sex")) & "</td>")
+                sb.AppendLine("<td style='white-space:initial;'>" & Age & " / " & GetGender(drFeed("Sex")) & "</td>")
                 sb.AppendLine("<td>" & HtmlText(drFeed("fb_Type")) & "</td>")
                 sb.AppendLine("<td style='width:5px'></td>")
                 If Type = "I" Then
@@ -400,7 +400,7 @@ NonDischarged:
 
                     End If
                     sb.AppendLine("        <td style=''>&nbsp</td>")
-                    sb.AppendLine("<td style=''>" & Age & " / " & oGen.GetGender(drFeeds("Sex")) & "</td>")
+                    sb.AppendLine("<td style=''>" & Age & " / " & GetGender(drFeeds("Sex")) & "</td>")
                     sb.AppendLine("        <td style=''>&nbsp</td>")
                     sb.AppendLine("<td style=''>" & HtmlText(drFeeds("fb_Type")) & "</td>")
                     sb.AppendLine("        <td style=''>&nbsp</td>")
@@ -641,13 +641,6 @@ NonDischarged:
         End Try
     End Sub
 
-    ''' <summary>
-    ''' Concatenating with "" turns Nothing or DBNull into empty text before encoding, so null
-    ''' columns render as blank cells instead of raising.
-    ''' </summary>
-    Private Function HtmlText(ByVal value As Object) As String
-        Return HttpUtility.HtmlEncode("" & value)
-    End Function
 #End Region
 
 End Class

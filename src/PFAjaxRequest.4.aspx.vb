@@ -141,7 +141,7 @@ Partial Public Class PFAjaxRequest
                             strAge = strAge & "<span style='color:orangered;'>" & drow("DayAge") & "</span>" & "D"
                         End If
                     End If
-                    hvtstr.AppendLine("<td>" & strAge & " / " & objGen.GetGender(drow("Sex")) & "</td>")
+                    hvtstr.AppendLine("<td>" & strAge & " / " & GetGender(drow("Sex")) & "</td>")
 
                     hvtstr.AppendLine("<td>" & HtmlText(drow("fb_Type")) & "</td>")
                     If Type = "I" Then
@@ -207,14 +207,6 @@ Partial Public Class PFAjaxRequest
 
 
 #Region "Code Migration"
-    ''' <summary>
-    ''' Concatenating with String.Empty turns DBNull or Nothing into "" before encoding, so null
-    ''' columns render as empty cells.
-    ''' </summary>
-    Private Shared Function HtmlText(ByVal value As Object) As String
-        Return HttpUtility.HtmlEncode(String.Empty & value)
-    End Function
-
     Private Sub RunScript(ByVal Script As String, Optional ByVal addScriptTag As Boolean = False)
         If addScriptTag = True Then
             ' The last argument True already adds the script tags. This flag only defers the code

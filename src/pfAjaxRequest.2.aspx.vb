@@ -144,7 +144,7 @@ Partial Class PFAjaxRequest
                         strAgeGender &= "<span style='color:orangered;'>" & dtrAppointWait("DayAge") & "</span>" & "D"
                     End If
 
-                    strList.AppendLine("<td>" & strAgeGender & " / " & GFun.GetGender(dtrAppointWait("Sex")) & "</td>")
+                    strList.AppendLine("<td>" & strAgeGender & " / " & GetGender(dtrAppointWait("Sex")) & "</td>")
                     strList.AppendLine("<td>" & dtrAppointWait("fb_Type") & "</td>")
                     If Type = "I" Then
                         strList.AppendLine("<td>" & dtrAppointWait("fb_IpNo") & "</td>")
