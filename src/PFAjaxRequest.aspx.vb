@@ -12,6 +12,32 @@ Partial Public Class PFAjaxRequest
     Inherits System.Web.UI.Page
 
     ''' <summary>
+    ''' Answers the AJAX call named by the request value Method; an unknown Method writes nothing.
+    ''' </summary>
+    Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+        Select Case Request("Method")
+            Case "FB_GetPatientsList"
+                FB_GetPatientsList(Request("FDate"), Request("Type"), Request("OPD"), Request("Dept"))
+            Case "FB_GetActionPendingList"
+                FB_GetActionPendingList(Request("FDate"), Request("TDate"), Request("Type"), Request("Group"), Request("chkActionPending"))
+            Case "EMR_EmployeeList"
+                EMR_EmployeeList(Request("Word"))
+            Case "FB_GetOptionList"
+                FB_GetOptionList(Request("Word"))
+            Case "FB_GetFeedBacks"
+                FB_GetFeedBacks(Request("FDate"), Request("TDate"), Request("Type"), Request("Status"), Request("chkPending"), Request("chkCompleted"))
+            Case "FB_GetPendingFeedBacksForCancel"
+                FB_GetPendingFeedBacksForCancel(Request("FDate"), Request("TDate"), Request("Type"), Request("PatientId"), Request("Flag"), Request("Mode"))
+            Case "FB_GetPatientsForFbGeneration"
+                FB_GetPatientsForFbGeneration(Request("FDate"), Request("Type"))
+            Case "EMR_LoadPatientInfo"
+                EMR_LoadPatientInfo(Request("PatientNo"), Request("CallFrom"))
+            Case "EMR_GetDateTime"
+                EMR_GetDateTime()
+        End Select
+    End Sub
+
+    ''' <summary>
     ''' Builds one HTML fragment and writes it to the response. It holds a patient list chosen by
     ''' Type ("I" in-patients, "O" out-patients, "DP" discharged, "D" discharge requested), followed
     ''' by the feedback summary panel. Any other Type writes the summary only.
