@@ -65,13 +65,13 @@ Partial Class PFAjaxRequest
             If Group <> "..Select.." Then
                 dtAppointWaiting = objPf.GetFeedBackList(Session("UserCode"), dFrom, dTo, Type, "ActionPending", "", "", "  (SELECT COUNT(*) FROM PFGROUPRIGHTS,PFBDETL WHERE PFGROUPRIGHTS.GR_CODE =PFBDETL.GR_CODE AND PFBDETL.PFB_ACTION_STATUS='N' AND PFBDETL.PFB_SLNO=A.PFB_SLNO AND  PFGROUPRIGHTS.GR_CODE = '" & Group.Replace("'", "''") & "' AND PFGROUPRIGHTS.EM_CODE IN (SELECT EM_CODE  FROM USEREMPLINK  WHERE US_CODE = '" & Session("UserCode") & "'))> 0 ")
                 dtDueimage = objPf.GetFeedBackList(Session("UserCode"), dFrom, dTo, Type, "ActionPending", "", "NoFilter", " (SELECT COUNT(*) FROM PFGROUPRIGHTS,PFBDETL WHERE PFGROUPRIGHTS.GR_CODE =PFBDETL.GR_CODE AND PFBDETL.PFB_ACTION_STATUS='N' AND PFBDETL.PFB_SLNO=A.PFB_SLNO AND  PFGROUPRIGHTS.GR_CODE = '" & Group.Replace("'", "''") & "' AND PFGROUPRIGHTS.EM_CODE IN (SELECT EM_CODE  FROM USEREMPLINK  WHERE US_CODE = '" & Session("UserCode") & "'))> 0 AND A.DISC_DATE is null")
-                If dtDueimage.Rows.Count > 0 Then
+                If dtDueimage.Select("[COUNTMNO] <= 0 ").Length > 0 Then
                     datterDuimg = dtDueimage.Select("[COUNTMNO] <= 0 ").CopyToDataTable()
                 End If
             Else
                 dtAppointWaiting = objPf.GetFeedBackList(Session("UserCode"), dFrom, dTo, Type, "ActionPending", "", "", "  (SELECT COUNT(*) FROM PFGROUPRIGHTS,PFBDETL WHERE PFGROUPRIGHTS.GR_CODE =PFBDETL.GR_CODE AND PFBDETL.PFB_ACTION_STATUS='N' AND PFBDETL.PFB_SLNO=A.PFB_SLNO AND   PFGROUPRIGHTS.EM_CODE IN (SELECT EM_CODE  FROM USEREMPLINK  WHERE US_CODE = '" & Session("UserCode") & "'))> 0 ")
                 dtDueimage = objPf.GetFeedBackList(Session("UserCode"), dFrom, dTo, Type, "ActionPending", "", "NoFilter", " (SELECT COUNT(*) FROM PFGROUPRIGHTS,PFBDETL WHERE PFGROUPRIGHTS.GR_CODE =PFBDETL.GR_CODE AND PFBDETL.PFB_ACTION_STATUS='N' AND PFBDETL.PFB_SLNO=A.PFB_SLNO AND   PFGROUPRIGHTS.EM_CODE IN (SELECT EM_CODE  FROM USEREMPLINK  WHERE US_CODE = '" & Session("UserCode") & "'))> 0 AND A.DISC_DATE is null")
-                If dtDueimage.Rows.Count > 0 Then
+                If dtDueimage.Select("[COUNTMNO] <= 0 ").Length > 0 Then
                     datterDuimg = dtDueimage.Select("[COUNTMNO] <= 0 ").CopyToDataTable()
                 End If
             End If
@@ -208,9 +208,9 @@ Partial Class PFAjaxRequest
             strList.AppendLine(" 	<h1 style='margin-top: 0px;'>Summary Informations</h1>             ")
             strList.AppendLine("      <!-- Summary Values and Notes -->                               ")
             strList.AppendLine("     <div class='SummaryMain'>                                        ")
-            If dtAppointWaiting.Rows.Count > 0 Then
+            If dtAppointWaitingAll.Rows.Count > 0 Then
 
-                iTotalDue = dtAppointWaiting.Select("[fb_PendStatus]='N' AND [fb_ActionStatus]='Y' AND [ActionReq] > 0").Count()
+                iTotalDue = dtAppointWaitingAll.Select("[fb_PendStatus]='N' AND [fb_ActionStatus]='Y' AND [ActionReq] > 0").Count()
                 iTotal = iTotal + iTotalDue
             End If
             strList.AppendLine("     	<div class='SummaryCount'>" & iTotalDue & "</div>")
@@ -278,7 +278,7 @@ Partial Class PFAjaxRequest
         Dim iPos As Int32 = 0
         For Each m As Match In Regex.Matches(sText, Regex.Escape(sWord), RegexOptions.IgnoreCase)
             sb.Append(HttpUtility.HtmlEncode(sText.Substring(iPos, m.Index - iPos)))
-            sb.Append("<span style='color:red'>" & HttpUtility.HtmlEncode(sWord) & "</span>")
+            sb.Append("<span style='color:red'>" & HttpUtility.HtmlEncode(m.Value) & "</span>")
             iPos = m.Index + m.Length
         Next
         sb.Append(HttpUtility.HtmlEncode(sText.Substring(iPos)))
