@@ -58,12 +58,11 @@ Namespace Cylaza.Mediware.CAS.Domain
         ''' keeps that patient; Filter, when given, is added with AND.
         ''' </summary>
         Public Function GetFeedBackList(ByVal UserCode As String, ByVal FromDate As Date, ByVal ToDate As Date, ByVal Type As String, ByVal Status As String, ByVal PatientNo As String, ByVal Flag As String, ByVal Filter As String) As DataTable
-            Dim sSql As String = "SELECT * FROM (SELECT PFBMAST.PFB_SLNO, PFBMAST.PFB_SLNO fb_pfbSlNo, PFBMAST.PFF_SLNO fb_formSlNo, PFBFORM.FBC_FORMNAME, " &
+            Dim sSql As String = "SELECT A.*, TO_CHAR(A.FB_DATE, 'DD/MM/YYYY') consultOrDischDate FROM (SELECT PFBMAST.PFB_SLNO, PFBMAST.PFB_SLNO fb_pfbSlNo, PFBMAST.PFF_SLNO fb_formSlNo, PFBFORM.FBC_FORMNAME, " &
                 "PATIENT.PT_NO fb_PtNo, PATIENT.PTC_ALIAS fb_AliasName, PATIENT.PTC_PTNAME fb_PtName, PATIENT.PTC_PHOTO PATIENTPHOTO, PATIENT.PTN_YEARAGE YearAge, " &
                 "PATIENT.PTN_MONTHAGE MonthAge, PATIENT.PTN_DAYAGE DayAge, PATIENT.PTC_SEX Sex, PATIENT.PTC_MOBILE fb_PtMob, PFBMAST.PFC_TYPE fb_Type, " &
                 "PFBMAST.IP_NO fb_IpNo, TO_CHAR(IPADMISS.IPD_DATE, 'DD/MM/YYYY') fb_AdmnDate, TO_CHAR(IPADMISS.IPD_DISC, 'DD/MM/YYYY') fb_DiscDate, " &
                 "IPADMISS.IPD_DISC DISC_DATE, CASE PFBMAST.PFC_TYPE WHEN 'O' THEN VISITDETL.VSD_DATE ELSE IPADMISS.IPD_DISC END FB_DATE, " &
-                "TO_CHAR(CASE PFBMAST.PFC_TYPE WHEN 'O' THEN VISITDETL.VSD_DATE ELSE IPADMISS.IPD_DISC END, 'DD/MM/YYYY') consultOrDischDate, " &
                 "TO_CHAR(PFBMAST.PFD_DATE, 'DD/MM/YYYY') feedbackDAte, TO_CHAR(PFBMAST.PFD_EDITDATE, 'DD/MM/YYYY') fb_editDate, " &
                 "PFBMAST.PFC_PENDSTATUS fb_PendStatus, PFBMAST.PFC_ACTIONSTATUS fb_ActionStatus, PFBMAST.PFC_CANCSTATUS fb_CancStatus, PFBMAST.PFC_CLOSEDSTATUS fb_ClosedStatus, " &
                 "(SELECT COUNT(*) FROM PFBDETL WHERE PFBDETL.PFB_SLNO = PFBMAST.PFB_SLNO AND PFBDETL.GR_CODE IS NOT NULL) ActionReq, " &
