@@ -1,12 +1,13 @@
 #!/usr/bin/env bash
-# Starts the site on http://127.0.0.1:8080/: MariaDB in its Oracle mode (the stand-in for the
-# Oracle database) with db/schema.sql and stubs/oracle.sql loaded, mono-fastcgi-server4 serving
-# src/, and nginx in front. Everything it writes goes to .run/; scripts/stop.sh stops it.
-# With --fresh the database is dropped and loaded anew.
+# Builds src/App.vbproj, then starts the site on http://127.0.0.1:8080/: MariaDB in its Oracle
+# mode (the stand-in for the Oracle database) with db/schema.sql and stubs/oracle.sql loaded,
+# mono-fastcgi-server4 serving src/, and nginx in front. Everything it writes goes to .run/;
+# scripts/stop.sh stops it. With --fresh the database is dropped and loaded anew.
 set -euo pipefail
 top=$(cd "$(dirname "$0")/.." && pwd)
 run=$top/.run
 mkdir -p "$run/nginx"
+dotnet build "$top/src/App.vbproj" -nologo -v q
 sql() { mariadb --no-defaults -uroot -S "$run/db.sock" "$@"; }
 
 if [ ! -d "$run/db/mysql" ]; then

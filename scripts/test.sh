@@ -1,9 +1,8 @@
 #!/usr/bin/env bash
-# Builds the page and the tests, starts the site as scripts/start.sh does (with a fresh
+# Builds the tests, builds and starts the site through scripts/start.sh (with a fresh
 # database), runs the tests under Mono and stops the site again.
 set -euo pipefail
 top=$(cd "$(dirname "$0")/.." && pwd)
-dotnet build "$top/src/App.vbproj" -nologo -v q
 dotnet build "$top/tests/Tests.vbproj" -nologo -v q
 trap '"$top/scripts/stop.sh"' EXIT
 "$top/scripts/stop.sh"
