@@ -148,9 +148,9 @@ Partial Public Class PFAjaxRequest
                         ' count is compared as the text "0". Any other value is shown as a badge
                         ' after the patient name.
                         If Drow("count") = "0" Then
-                            strBuild.AppendLine(Drow("PatientName") & "</td>")
+                            strBuild.AppendLine(HtmlText(Drow("PatientName")) & "</td>")
                         Else
-                            strBuild.AppendLine(Drow("PatientName") & "&nbsp;<span class='UserName' style='border-radius:10px 10px 10px 10px;vertical-align: super;padding-right: 10px;margin-left:10px'>" & Drow("count") & "</span></td>")
+                            strBuild.AppendLine(HtmlText(Drow("PatientName")) & "&nbsp;<span class='UserName' style='border-radius:10px 10px 10px 10px;vertical-align: super;padding-right: 10px;margin-left:10px'>" & Drow("count") & "</span></td>")
                         End If
 
                         ' The age is built only from parts that are non-null and greater than
@@ -372,9 +372,9 @@ Partial Public Class PFAjaxRequest
                         End If
                         ' The badge rule here is the same as in the in-patient list.
                         If dRow("count") = "0" Then
-                            strBuild.AppendLine(dRow("PatientName") & "</td>")
+                            strBuild.AppendLine(HtmlText(dRow("PatientName")) & "</td>")
                         Else
-                            strBuild.AppendLine(dRow("PatientName") & "&nbsp;<span class='UserName' style='border-radius:10px 10px 10px 10px;vertical-align: super;padding-right: 10px;margin-left:10px'>" & dRow("count") & "</span></td>")
+                            strBuild.AppendLine(HtmlText(dRow("PatientName")) & "&nbsp;<span class='UserName' style='border-radius:10px 10px 10px 10px;vertical-align: super;padding-right: 10px;margin-left:10px'>" & dRow("count") & "</span></td>")
                         End If
 
                         Dim Pt_Age As String = ""
@@ -556,10 +556,10 @@ Partial Public Class PFAjaxRequest
                             strBuild.AppendLine("<td style='white-space:initial;'><img src='" & oHospitalSettingsDto.WebImagePath & "/PatientPhoto/" & Drow("PatientPhoto") & "' class='PInfoTd' style='width:20px;vertical-align: bottom;' id='imgPatient'/>")
                         End If
                         If Drow("count") = "0" Then
-                            strBuild.AppendLine(Drow("PatientName") & "</td>")
+                            strBuild.AppendLine(HtmlText(Drow("PatientName")) & "</td>")
 
                         Else
-                            strBuild.AppendLine(Drow("PatientName") & "&nbsp;<span class='UserName' style='border-radius:10px 10px 10px 10px;white-space:initial;vertical-align: super;padding-right: 10px;margin-left:10px'>" & Drow("count") & "</span></td>")
+                            strBuild.AppendLine(HtmlText(Drow("PatientName")) & "&nbsp;<span class='UserName' style='border-radius:10px 10px 10px 10px;white-space:initial;vertical-align: super;padding-right: 10px;margin-left:10px'>" & Drow("count") & "</span></td>")
 
                         End If
 
@@ -672,7 +672,7 @@ Partial Public Class PFAjaxRequest
                         Else
                             strBuild.AppendLine("<td style='white-space:initial;'><img src='" & oHospitalSettingsDto.WebImagePath & "/PatientPhoto/" & Drow("PatientPhoto") & "' style='width:20px;vertical-align: bottom;' id='imgPatient'/>")
                         End If
-                        strBuild.AppendLine(Drow("PatientName") & "</td>")
+                        strBuild.AppendLine(HtmlText(Drow("PatientName")) & "</td>")
                         Dim Pt_Age As String = ""
                         If Not IsDBNull(Drow("PTN_YEARAGE")) Then
                             If (Drow("PTN_YEARAGE") > 0) Then

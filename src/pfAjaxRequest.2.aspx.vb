@@ -124,15 +124,15 @@ Partial Class PFAjaxRequest
                     iSl = iSl + 1
                     strList.AppendLine("<tr>")
                     strList.AppendLine("<td>" & iSl & "</td>")
-                    strList.AppendLine("<td>" & dtrAppointWait("fb_PtNo") & "</td>")
+                    strList.AppendLine("<td>" & HtmlText(dtrAppointWait("fb_PtNo")) & "</td>")
                     ''PATIENT PHOTO
                     strList.AppendLine("<td style='font-weight:bold;vertical-align:middle;' class='' valign='middle'>")
                     If IsDBNull(dtrAppointWait("PATIENTPHOTO")) Then
                         strList.AppendLine("<img src='../img/nophoto.png' style='width:20px;' id='imgPatient'/>")
                     Else
-                        strList.AppendLine("<img src='" & objHosDto.WebImagePath & "/PatientPhoto/" & dtrAppointWait("PATIENTPHOTO") & "' style='width:20px;vertical-align: bottom;' id='imgPatient'/>")
+                        strList.AppendLine("<img src='" & objHosDto.WebImagePath & "/PatientPhoto/" & HtmlText(dtrAppointWait("PATIENTPHOTO")) & "' style='width:20px;vertical-align: bottom;' id='imgPatient'/>")
                     End If
-                    strList.AppendLine(dtrAppointWait("fb_AliasName").ToString.Replace(".", "") & ". " & dtrAppointWait("fb_PtName") & "</td>")
+                    strList.AppendLine(HtmlText(dtrAppointWait("fb_AliasName").ToString.Replace(".", "")) & ". " & HtmlText(dtrAppointWait("fb_PtName")) & "</td>")
                     strAgeGender = ""
                     If Not IsDBNull(dtrAppointWait("YearAge")) AndAlso dtrAppointWait("YearAge") > 0 Then
                         strAgeGender = "<span style='color:orangered;'>" & dtrAppointWait("YearAge") & "</span>" & "Y "
@@ -147,14 +147,14 @@ Partial Class PFAjaxRequest
                     strList.AppendLine("<td>" & strAgeGender & " / " & GetGender(dtrAppointWait("Sex")) & "</td>")
                     strList.AppendLine("<td>" & dtrAppointWait("fb_Type") & "</td>")
                     If Type = "I" Then
-                        strList.AppendLine("<td>" & dtrAppointWait("fb_IpNo") & "</td>")
+                        strList.AppendLine("<td>" & HtmlText(dtrAppointWait("fb_IpNo")) & "</td>")
                     End If
                     If Not IsDBNull(dtrAppointWait("fb_IpNo")) Then
-                        strIPPTDetails &= "data-ipno='" & dtrAppointWait("fb_IpNo") & "' "
+                        strIPPTDetails &= "data-ipno='" & HtmlText(dtrAppointWait("fb_IpNo")) & "' "
                     Else
                         strIPPTDetails &= "data-ipno='' "
                     End If
-                    strIPPTDetails &= "data-ptno='" & dtrAppointWait("fb_PtNo") & "' "
+                    strIPPTDetails &= "data-ptno='" & HtmlText(dtrAppointWait("fb_PtNo")) & "' "
                     strIPPTDetails &= "data-formno='" & dtrAppointWait("fb_formSlNo") & "' "
                     strIPPTDetails &= "data-fbslno='" & dtrAppointWait("fb_pfbSlNo") & "' "
                     strIPPTDetails &= "data-fbDate='" & dtrAppointWait("consultOrDischDate") & "' "
@@ -211,7 +211,7 @@ Partial Class PFAjaxRequest
             If dtAppointWaitingAll.Rows.Count > 0 Then
 
                 iTotalDue = dtAppointWaitingAll.Select("[fb_PendStatus]='N' AND [fb_ActionStatus]='Y' AND [ActionReq] > 0").Count()
-                iTotal = iTotal + iTotalDue
+                iTotal = dtAppointWaitingAll.Rows.Count
             End If
             strList.AppendLine("     	<div class='SummaryCount'>" & iTotalDue & "</div>")
             strList.AppendLine("         <div class='SummaryNote'>Pending Feedbacks</div>          ")

@@ -23,10 +23,16 @@ Public Class ActionPendingListTests
         Admission("IA2", "AP2", "B1", Today.AddDays(-3), Today.AddHours(8))
         Feedback(2, "AP2", "I", "IA2", "N", "Y")
         ActionLine(2, "G2", "N")
+        Feedback(3, "AP2", "I", "IA2", "N", "N")
+        Patient("AP4", "FAY & SON")
+        Admission("IA4", "AP4", "B1", Today.AddDays(-3), Today.AddHours(8))
+        Feedback(4, "AP4", "I", "IA4", "N", "Y")
+        ActionLine(4, "G1", "N")
         Dim sHtml As String = List("..Select..")
         Assert.Contains("CAROL WAITING", sHtml)
+        Assert.Contains("FAY &amp; SON", sHtml)
         Assert.DoesNotContain("DAVE ELSEWHERE", sHtml)
-        Assert.Equal({2, 2}, SummaryCounts(sHtml))
+        Assert.Equal({3, 4}, SummaryCounts(sHtml))
     End Sub
 
     <Fact>
@@ -47,6 +53,7 @@ Public Class ActionPendingListTests
         Dim sHtml As String = List("..Select..", "Y")
         Assert.Contains("CAROL WAITING", sHtml)
         Assert.DoesNotContain("EVE STAYING", sHtml)
+        Assert.Contains("CAROL WAITING", List("G1", "Y"))
     End Sub
 
 End Class

@@ -12,12 +12,12 @@ Public Class PatientsListTests
     <Fact>
     Public Sub InPatientListKeepsOnlyBedsInTheUsersRoomRights()
         Reset()
-        Patient("PL1", "ALICE ROOM")
+        Patient("PL1", "ALICE & ROOM")
         Patient("PL2", "BOB WARD")
         Admission("IP1", "PL1", "B1", Today.AddDays(-2))
         Admission("IP2", "PL2", "B2", Today.AddDays(-2))
         Dim sHtml As String = List("I")
-        Assert.Contains("ALICE ROOM", sHtml)
+        Assert.Contains("ALICE &amp; ROOM", sHtml)
         Assert.Contains("<td id='ip_No' style=' white-space:initial;'>IP1</td>", sHtml)
         Assert.DoesNotContain("BOB WARD", sHtml)
     End Sub
