@@ -575,7 +575,7 @@ NonDischarged:
             NDisc = 0
             'Cancelled FeedBacks'
             If chkCompleted = "Y" And chkPending = "Y" And Type = "I" Then
-                NDisc = OldNonDisc.Select("[fb_CancStatus]='Y'  AND [fb_ClosedStatus]='N'  AND [rights]='true'").Count()
+                NDisc = dtNonDischarged.Select("[fb_CancStatus]='Y' AND [fb_PendStatus]='N' AND [fb_ClosedStatus]='N'").Count() + OldNonDisc.Select("[fb_CancStatus]='Y'  AND [fb_ClosedStatus]='N'  AND [rights]='true'").Count()
             ElseIf chkPending = "Y" And Type = "I" Then
                 NDisc = OldNonDisc.Select("[fb_CancStatus]='Y'  AND [fb_ClosedStatus]='N'  AND [rights]='true'").Count()
             ElseIf chkCompleted = "Y" And Type = "I" Then

@@ -3,8 +3,8 @@ Public Class FeedBacksTests
 
     Private Shared ReadOnly Today As Date = Date.Today
 
-    Private Shared Function Feedbacks(ByVal Type As String, Optional ByVal ChkPending As String = "") As String
-        Return CallPage("Method=FB_GetFeedBacks&Type=" & Type & "&Status=All&chkPending=" & ChkPending & "&FDate=" & Dmy(Today) & "&TDate=" & Dmy(Today))
+    Private Shared Function Feedbacks(ByVal Type As String, Optional ByVal ChkPending As String = "", Optional ByVal ChkCompleted As String = "") As String
+        Return CallPage("Method=FB_GetFeedBacks&Type=" & Type & "&Status=All&chkPending=" & ChkPending & "&chkCompleted=" & ChkCompleted & "&FDate=" & Dmy(Today) & "&TDate=" & Dmy(Today))
     End Function
 
     <Fact>
@@ -47,12 +47,14 @@ Public Class FeedBacksTests
         Admission("IF2", "FI2", "B1", Today.AddDays(-3))
         Feedback(1, "FI1", "I", "IF1", "Y", "N")
         Feedback(2, "FI2", "I", "IF2", "Y", "N")
+        Feedback(3, "FI2", "I", "IF2", "N", "N", Cancelled:="Y")
         Dim sWithout As String = Feedbacks("I")
         Assert.DoesNotContain("JACK ADMITTED", sWithout)
         Assert.Equal({1, 0, 0, 0, 0, 0, 1}, SummaryCounts(sWithout))
         Dim sWith As String = Feedbacks("I", "Y")
         Assert.Matches("<td>2</td>\s*<td style='white-space:initial;'>FI2</td>", sWith)
         Assert.Equal({2, 0, 0, 0, 0, 1, 2}, SummaryCounts(sWith))
+        Assert.Equal({2, 0, 0, 1, 0, 2, 3}, SummaryCounts(Feedbacks("I", "Y", "Y")))
     End Sub
 
 End Class
