@@ -137,7 +137,7 @@ Partial Class PFAjaxRequest
                     ' from being empty.
                     If Count = 0 Then
                         strBResult.AppendLine("<tr>")
-                        strBResult.AppendLine("<td colspan='12' style='text-align:center'>No In Patients !</td>")
+                        strBResult.AppendLine("<td colspan='16' style='text-align:center'>No In Patients !</td>")
                         strBResult.AppendLine("</tr>")
                     End If
 
