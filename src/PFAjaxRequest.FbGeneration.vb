@@ -258,7 +258,7 @@ Partial Class PFAjaxRequest
                     ' The Token header and the Token cell in each row are guarded by the same
                     ' AppointmentMode test. Changing one without the other shifts every later
                     ' column under the wrong header.
-                    If HospitalSettings.AppointmentMode = 1 Then
+                    If HospitalSettings.AppointmentMode = HospitalSettingsDto.AppointmentModes.Token Then
                         strBResult.AppendLine("        <th>Token</th>")
                     End If
                     strBResult.AppendLine("        <th>Arrived Time</th>")
@@ -322,7 +322,7 @@ Partial Class PFAjaxRequest
                         End If
                         strBResult.AppendLine("<td>" & HtmlText(dr("Nationality")) & "</td>")
 
-                        If HospitalSettings.AppointmentMode = 1 Then
+                        If HospitalSettings.AppointmentMode = HospitalSettingsDto.AppointmentModes.Token Then
                             strBResult.AppendLine("<td>" & HtmlText(dr("vsn_token")) & "</td>")
                         End If
                         strBResult.AppendLine("<td>" & HtmlText(dr("VISIT")) & "</td>")
