@@ -36,7 +36,6 @@ Partial Class PFAjaxRequest
         Dim dFrom As Date
         Dim dTo As Date
         Dim iSl As Int32 = 0
-        Dim strDocs As String = ""
         Dim strAgeGender As String
         Dim objHosDto As New HospitalSettingsDto
         Dim objPatDom As New PatientBLL
@@ -44,7 +43,7 @@ Partial Class PFAjaxRequest
         Dim objRefDom As New ReferenceBLL
         Dim objInvestigationBLL As New InvestigationBLL
         Dim objDr As New DoctorBLL
-        Dim dtDueimage, datterDuimg As New DataTable
+        Dim dtNonDischarged, dtNonDischargedDue As New DataTable
         Dim strIPPTDetails As String = ""
         Try
 
@@ -64,15 +63,15 @@ Partial Class PFAjaxRequest
             End If
             If Group <> "..Select.." Then
                 dtAppointWaiting = objPf.GetFeedBackList(Session("UserCode"), dFrom, dTo, Type, "ActionPending", "", "", "  (SELECT COUNT(*) FROM PFGROUPRIGHTS,PFBDETL WHERE PFGROUPRIGHTS.GR_CODE =PFBDETL.GR_CODE AND PFBDETL.PFB_ACTION_STATUS='N' AND PFBDETL.PFB_SLNO=A.PFB_SLNO AND  PFGROUPRIGHTS.GR_CODE = '" & Group.Replace("'", "''") & "' AND PFGROUPRIGHTS.EM_CODE IN (SELECT EM_CODE  FROM USEREMPLINK  WHERE US_CODE = '" & Session("UserCode") & "'))> 0 ")
-                dtDueimage = objPf.GetFeedBackList(Session("UserCode"), dFrom, dTo, Type, "ActionPending", "", "NoFilter", " (SELECT COUNT(*) FROM PFGROUPRIGHTS,PFBDETL WHERE PFGROUPRIGHTS.GR_CODE =PFBDETL.GR_CODE AND PFBDETL.PFB_ACTION_STATUS='N' AND PFBDETL.PFB_SLNO=A.PFB_SLNO AND  PFGROUPRIGHTS.GR_CODE = '" & Group.Replace("'", "''") & "' AND PFGROUPRIGHTS.EM_CODE IN (SELECT EM_CODE  FROM USEREMPLINK  WHERE US_CODE = '" & Session("UserCode") & "'))> 0 AND A.DISC_DATE is null")
-                If dtDueimage.Select("[COUNTMNO] <= 0 ").Length > 0 Then
-                    datterDuimg = dtDueimage.Select("[COUNTMNO] <= 0 ").CopyToDataTable()
+                dtNonDischarged = objPf.GetFeedBackList(Session("UserCode"), dFrom, dTo, Type, "ActionPending", "", "NoFilter", " (SELECT COUNT(*) FROM PFGROUPRIGHTS,PFBDETL WHERE PFGROUPRIGHTS.GR_CODE =PFBDETL.GR_CODE AND PFBDETL.PFB_ACTION_STATUS='N' AND PFBDETL.PFB_SLNO=A.PFB_SLNO AND  PFGROUPRIGHTS.GR_CODE = '" & Group.Replace("'", "''") & "' AND PFGROUPRIGHTS.EM_CODE IN (SELECT EM_CODE  FROM USEREMPLINK  WHERE US_CODE = '" & Session("UserCode") & "'))> 0 AND A.DISC_DATE is null")
+                If dtNonDischarged.Select("[COUNTMNO] <= 0 ").Length > 0 Then
+                    dtNonDischargedDue = dtNonDischarged.Select("[COUNTMNO] <= 0 ").CopyToDataTable()
                 End If
             Else
                 dtAppointWaiting = objPf.GetFeedBackList(Session("UserCode"), dFrom, dTo, Type, "ActionPending", "", "", "  (SELECT COUNT(*) FROM PFGROUPRIGHTS,PFBDETL WHERE PFGROUPRIGHTS.GR_CODE =PFBDETL.GR_CODE AND PFBDETL.PFB_ACTION_STATUS='N' AND PFBDETL.PFB_SLNO=A.PFB_SLNO AND   PFGROUPRIGHTS.EM_CODE IN (SELECT EM_CODE  FROM USEREMPLINK  WHERE US_CODE = '" & Session("UserCode") & "'))> 0 ")
-                dtDueimage = objPf.GetFeedBackList(Session("UserCode"), dFrom, dTo, Type, "ActionPending", "", "NoFilter", " (SELECT COUNT(*) FROM PFGROUPRIGHTS,PFBDETL WHERE PFGROUPRIGHTS.GR_CODE =PFBDETL.GR_CODE AND PFBDETL.PFB_ACTION_STATUS='N' AND PFBDETL.PFB_SLNO=A.PFB_SLNO AND   PFGROUPRIGHTS.EM_CODE IN (SELECT EM_CODE  FROM USEREMPLINK  WHERE US_CODE = '" & Session("UserCode") & "'))> 0 AND A.DISC_DATE is null")
-                If dtDueimage.Select("[COUNTMNO] <= 0 ").Length > 0 Then
-                    datterDuimg = dtDueimage.Select("[COUNTMNO] <= 0 ").CopyToDataTable()
+                dtNonDischarged = objPf.GetFeedBackList(Session("UserCode"), dFrom, dTo, Type, "ActionPending", "", "NoFilter", " (SELECT COUNT(*) FROM PFGROUPRIGHTS,PFBDETL WHERE PFGROUPRIGHTS.GR_CODE =PFBDETL.GR_CODE AND PFBDETL.PFB_ACTION_STATUS='N' AND PFBDETL.PFB_SLNO=A.PFB_SLNO AND   PFGROUPRIGHTS.EM_CODE IN (SELECT EM_CODE  FROM USEREMPLINK  WHERE US_CODE = '" & Session("UserCode") & "'))> 0 AND A.DISC_DATE is null")
+                If dtNonDischarged.Select("[COUNTMNO] <= 0 ").Length > 0 Then
+                    dtNonDischargedDue = dtNonDischarged.Select("[COUNTMNO] <= 0 ").CopyToDataTable()
                 End If
             End If
 
@@ -116,7 +115,7 @@ Partial Class PFAjaxRequest
             Dim dtDueStatus As New DataTable
             Dim iloop As Int32 = 0
             dtDueStatus = dtAppointWaiting
-2019:
+NonDisc:
             If dtDueStatus.Rows.Count > 0 Then
 
                 For Each dtrAppointWait As DataRow In dtDueStatus.Select("[fb_PendStatus]='N' AND [fb_ActionStatus]='Y' AND [ActionReq] > 0 AND [COUNTMNO] <= 0")
@@ -173,9 +172,9 @@ Partial Class PFAjaxRequest
                 Next
             End If
             If iloop = 0 And chkActionPending = "Y" And Type = "I" Then
-                dtDueStatus = datterDuimg
+                dtDueStatus = dtNonDischargedDue
                 iloop = 1
-                GoTo 2019
+                GoTo NonDisc
             End If
             If iSl = 0 Then
 
@@ -193,11 +192,8 @@ Partial Class PFAjaxRequest
             strList.AppendLine(" </div>")
 
             Dim iTotalDue As Int32 = 0
-            Dim iTotalNonDue As Int32 = 0
             Dim iTotal As Int32 = 0
-            Dim strClick As String = ""
             Dim dtAppointWaitingAll As New DataTable
-            dtAppointWaitingAll = New DataTable
             dtAppointWaitingAll = objPf.GetFeedBackList(Session("UserCode"), dFrom, dTo, Type, "", "", "", "")
             dtAppointWaiting = objPf.GetFeedBackList(Session("UserCode"), dFrom, dTo, Type, "PAll", "", "", "")
 
@@ -217,9 +213,8 @@ Partial Class PFAjaxRequest
             strList.AppendLine("         <div class='SummaryNote'>Pending Feedbacks</div>          ")
             strList.AppendLine("     </div>")
 
-            iTotalNonDue = iTotal
             strList.AppendLine("     <div class='SummaryMain'>                                        ")
-            strList.AppendLine("     	<div class='SummaryCount'>" & iTotalNonDue & "</div>")
+            strList.AppendLine("     	<div class='SummaryCount'>" & iTotal & "</div>")
             strList.AppendLine("         <div class='SummaryNote'><b class='DocName'>Total Feedbacks</b></div>  ")
             strList.AppendLine("     </div>")
             strList.AppendLine(" </div> ")
