@@ -52,7 +52,7 @@ Partial Public Class PFAjaxRequest
         Dim strBuild As New System.Text.StringBuilder
         Dim dDate, DTo As DateTime
         Dim iRcount As Integer
-        Dim Tooltip As String = ""
+        Dim strDataAttributes As String = ""
         iRcount = 0
         Dim oSettingsBLL As New SettingsBLL
         Dim oHospitalSettingsDto As New HospitalSettingsDto
@@ -60,7 +60,7 @@ Partial Public Class PFAjaxRequest
         Dim oInvestigationBLL As New InvestigationBLL
         Dim oDoctorBLL As New DoctorBLL
 
-        Dim fncCount As Integer
+        Dim iPart As Integer
 
         Try
             ' An empty or unparsable FDate falls back to today, and so does TDate. Both are read
@@ -198,16 +198,16 @@ Partial Public Class PFAjaxRequest
                         strBuild.AppendLine("<td></td>")
                         ' The row's keys ride as data- attributes on the hidden cancel image.
                         ' In-patient rows fill data-ipno and leave data-vscSlNo empty.
-                        Tooltip = ""
+                        strDataAttributes = ""
 
-                        Tooltip = Tooltip & "data-ptno='" & Drow("pt_no") & "' "
-                        Tooltip = Tooltip & "data-ipno='" & Drow("IP_NO") & "' "
-                        Tooltip = Tooltip & "data-adDate='" & Drow("AdmitDate") & "' "
-                        Tooltip = Tooltip & "data-vscSlNo='' "
-                        Tooltip = Tooltip & "data-doCode='" & Drow("DO_CODE") & "' "
+                        strDataAttributes = strDataAttributes & "data-ptno='" & Drow("pt_no") & "' "
+                        strDataAttributes = strDataAttributes & "data-ipno='" & Drow("IP_NO") & "' "
+                        strDataAttributes = strDataAttributes & "data-adDate='" & Drow("AdmitDate") & "' "
+                        strDataAttributes = strDataAttributes & "data-vscSlNo='' "
+                        strDataAttributes = strDataAttributes & "data-doCode='" & Drow("DO_CODE") & "' "
                         strBuild.AppendLine("<td ><input type='button' style='font-weight: normal;left: 0px; '  class='Attach NewButton'   id='Attach' value='Feedback Entry' /></td>")
-                        strBuild.AppendLine("<td  ><img src='../Img/Clear.png' style='display:none' class='PLink' " & Tooltip & " title='Cancel Patient Feedback'></td>")
-                        Tooltip = ""
+                        strBuild.AppendLine("<td  ><img src='../Img/Clear.png' style='display:none' class='PLink' " & strDataAttributes & " title='Cancel Patient Feedback'></td>")
+                        strDataAttributes = ""
 
                         strBuild.AppendLine("</tr>")
                     Next
@@ -459,32 +459,32 @@ Partial Public Class PFAjaxRequest
 
                         strBuild.AppendLine("<td>&nbsp;</td>")
 
-                        Dim strDiagList As String = ""
-                        Dim Vslist() As String
-                        Vslist = dRow("VSD_DATE").Split("-")
-                        If (Vslist.Length > 0) Then
-                            For fncCount = 0 To Vslist.Length - 1
-                                If strDiagList = "" Then
-                                    strDiagList = Vslist(fncCount)
+                        Dim strVisitDate As String = ""
+                        Dim VisitDateParts() As String
+                        VisitDateParts = dRow("VSD_DATE").Split("-")
+                        If (VisitDateParts.Length > 0) Then
+                            For iPart = 0 To VisitDateParts.Length - 1
+                                If strVisitDate = "" Then
+                                    strVisitDate = VisitDateParts(iPart)
                                 Else
-                                    strDiagList = strDiagList & "," & Vslist(fncCount).Trim()
+                                    strVisitDate = strVisitDate & "," & VisitDateParts(iPart).Trim()
 
                                 End If
                             Next
                         End If
 
-                        Tooltip = dRow("PT_NO") & ",00," & strDiagList
+                        strDataAttributes = dRow("PT_NO") & ",00," & strVisitDate
                         strBuild.AppendLine("<td style='text-align:left'><input type='button' style='font-weight: normal;left: 0px; '  class='Attach NewButton'   id='Attach' value='Feedback Entry' /></td>")
-                        Tooltip = ""
+                        strDataAttributes = ""
 
                         ' Out-patient rows do the reverse: data-ipno is empty and data-vscSlNo
                         ' carries the visit serial.
-                        Tooltip = Tooltip & "data-ipno='' "
-                        Tooltip = Tooltip & "data-ptno='" & dRow("PT_NO") & "' "
-                        Tooltip = Tooltip & "data-adDate='" & dRow("VSD_DATE") & "' "
-                        Tooltip = Tooltip & "data-vscSlNo='" & dRow("vsc_slno") & "' "
-                        Tooltip = Tooltip & "data-doCode='" & dRow("do_Code") & "' "
-                        strBuild.AppendLine("<td style='white-space:initial;' ><img src='../Img/Clear.png' style='display:none' class='PLink' " & Tooltip & " title='Cancel Patient Feedback'></td>")
+                        strDataAttributes = strDataAttributes & "data-ipno='' "
+                        strDataAttributes = strDataAttributes & "data-ptno='" & dRow("PT_NO") & "' "
+                        strDataAttributes = strDataAttributes & "data-adDate='" & dRow("VSD_DATE") & "' "
+                        strDataAttributes = strDataAttributes & "data-vscSlNo='" & dRow("vsc_slno") & "' "
+                        strDataAttributes = strDataAttributes & "data-doCode='" & dRow("do_Code") & "' "
+                        strBuild.AppendLine("<td style='white-space:initial;' ><img src='../Img/Clear.png' style='display:none' class='PLink' " & strDataAttributes & " title='Cancel Patient Feedback'></td>")
                         strBuild.AppendLine("</tr>")
                     Next
                     ' The placeholder row appears only when no row passed the status filter.
@@ -599,16 +599,16 @@ Partial Public Class PFAjaxRequest
                         strBuild.AppendLine("<td title='Discharged Date' style='white-space:initial;'>" & Drow("DiscDate") & "</td>")
                         ' Discharged rows also carry data-DiscDate, and they leave data-doCode
                         ' empty.
-                        Tooltip = ""
-                        Tooltip = Tooltip & "data-ptno='" & Drow("pt_no") & "' "
-                        Tooltip = Tooltip & "data-ipno='" & Drow("IP_NO") & "' "
-                        Tooltip = Tooltip & "data-adDate='" & Drow("AdmitDate") & "' "
-                        Tooltip = Tooltip & "data-vscSlNo='' "
-                        Tooltip = Tooltip & "data-doCode='' "
-                        Tooltip = Tooltip & "data-DiscDate='" & Drow("DiscDate") & "' "
+                        strDataAttributes = ""
+                        strDataAttributes = strDataAttributes & "data-ptno='" & Drow("pt_no") & "' "
+                        strDataAttributes = strDataAttributes & "data-ipno='" & Drow("IP_NO") & "' "
+                        strDataAttributes = strDataAttributes & "data-adDate='" & Drow("AdmitDate") & "' "
+                        strDataAttributes = strDataAttributes & "data-vscSlNo='' "
+                        strDataAttributes = strDataAttributes & "data-doCode='' "
+                        strDataAttributes = strDataAttributes & "data-DiscDate='" & Drow("DiscDate") & "' "
                         strBuild.AppendLine("<td style='white-space:initial;' ><input type='button' style='font-weight: normal;left: 0px; '  class='Attach NewButton'   id='Attach' value='Feedback Entry' /></td>")
-                        strBuild.AppendLine("<td style='white-space:initial;' ><img src='../Img/Clear.png' style='display:none' class='PLink' " & Tooltip & " title='Cancel Patient Feedback'></td>")
-                        Tooltip = ""
+                        strBuild.AppendLine("<td style='white-space:initial;' ><img src='../Img/Clear.png' style='display:none' class='PLink' " & strDataAttributes & " title='Cancel Patient Feedback'></td>")
+                        strDataAttributes = ""
                         strBuild.AppendLine("</tr>")
                     Next
                     ' The placeholder row appears only when no patient was discharged in the
@@ -698,13 +698,12 @@ Partial Public Class PFAjaxRequest
                         strBuild.AppendLine("<td style='white-space:initial;'>" & Drow("RoomType") & "</td>")
                         strBuild.AppendLine("<td style='white-space:initial;'>" & Drow("AdmitDate") & "</td>")
 
-                        Tooltip = ""
+                        strDataAttributes = ""
 
                         strBuild.AppendLine("<td></td>")
-                        Dim annNoPt As String = ""
 
-                        Tooltip = Tooltip & "data-ptno='" & Drow("PT_NO") & "' "
-                        Tooltip = ""
+                        strDataAttributes = strDataAttributes & "data-ptno='" & Drow("PT_NO") & "' "
+                        strDataAttributes = ""
 
                         strBuild.AppendLine("</tr>")
                     Next
@@ -718,7 +717,6 @@ Partial Public Class PFAjaxRequest
             ' Final accumulates the five summary counts for the total line.
             Dim Count As Integer
             Dim Final As Integer = 0
-            Dim addr As String = ""
 
             Dim Fb_dt As New DataTable()
             Dim Appro_Dt As New DataTable()
