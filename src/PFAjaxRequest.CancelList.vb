@@ -14,11 +14,10 @@ Partial Public Class PFAjaxRequest
         Dim objAppointBLL As New Cylaza.Mediware.CAS.Domain.AppointmentBLL
         Dim dtFeedbacks As New DataTable, dtAppBookingList As New DataTable, objGen As New GenFunction
 
-        Dim hvtstr As New StringBuilder
+        Dim strHtml As New StringBuilder
         Dim objSettingsBLL As Cylaza.Mediware.CAS.Domain.SettingsBLL
         Dim dtStartDate As DateTime, dtToDate As DateTime
         Dim iCount As Integer = 0
-        Dim strStatusTmp As String = ""
 
 
         Dim objPBLL As New Cylaza.Mediware.CAS.Domain.PatientBLL
@@ -61,68 +60,68 @@ Partial Public Class PFAjaxRequest
                 dtFeedbacks = objPFBLL.GetFeedBackList(Session("UserCode"), dtStartDate, dtToDate, Type, "PendingAll", PatientId, Flag, "")
 
                 objSettingDto = objSettingsBLL.GetHospitalSettings()
-                hvtstr.AppendLine("<div id='DivDashBoardOP' class='LGShadow' style='width:100%;'>")
+                strHtml.AppendLine("<div id='DivDashBoardOP' class='LGShadow' style='width:100%;'>")
                 ' Only "O" and "I" get a heading and their own date columns. Any other Type gets
                 ' neither.
                 If Type = "O" Then
-                    hvtstr.AppendLine("   <h1>Pending <span class='SelList'>Out Patient</span> Feedbacks </h1>")
+                    strHtml.AppendLine("   <h1>Pending <span class='SelList'>Out Patient</span> Feedbacks </h1>")
                 ElseIf Type = "I" Then
-                    hvtstr.AppendLine("   <h1>Pending <span class='SelList'>In Patient</span> Feedbacks </h1>")
+                    strHtml.AppendLine("   <h1>Pending <span class='SelList'>In Patient</span> Feedbacks </h1>")
                 End If
-                hvtstr.AppendLine("   " & vbTab & "<div id='DivOutPatListPending' style='height:390px'>")
-                hvtstr.AppendLine("    <table width='100%'  border='0' cellspacing='0' cellpadding='4' class='CommonTable' id='tblOpWaiting' >")
-                hvtstr.AppendLine("    <thead>")
-                hvtstr.AppendLine("      <tr>")
-                hvtstr.AppendLine("        <th align='center'>Sl#</th>")
-                hvtstr.AppendLine("        <th>Patient ID</th>")
-                hvtstr.AppendLine("        <th>Patient Name</th>")
-                hvtstr.AppendLine("        <th>Age/Gender</th>")
-                hvtstr.AppendLine("        <th>Type</th>")
+                strHtml.AppendLine("   " & vbTab & "<div id='DivOutPatListPending' style='height:390px'>")
+                strHtml.AppendLine("    <table width='100%'  border='0' cellspacing='0' cellpadding='4' class='CommonTable' id='tblOpWaiting' >")
+                strHtml.AppendLine("    <thead>")
+                strHtml.AppendLine("      <tr>")
+                strHtml.AppendLine("        <th align='center'>Sl#</th>")
+                strHtml.AppendLine("        <th>Patient ID</th>")
+                strHtml.AppendLine("        <th>Patient Name</th>")
+                strHtml.AppendLine("        <th>Age/Gender</th>")
+                strHtml.AppendLine("        <th>Type</th>")
 
                 ' This header column and the per-row IP No cell must both depend on Type "I", or
                 ' the columns shift.
                 If Type = "I" Then
-                    hvtstr.AppendLine("        <th>IP No</th>")
+                    strHtml.AppendLine("        <th>IP No</th>")
                 End If
 
-                hvtstr.AppendLine("        <th></th>")
-                hvtstr.AppendLine("        <th>Feedback Date</th>")
+                strHtml.AppendLine("        <th></th>")
+                strHtml.AppendLine("        <th>Feedback Date</th>")
 
                 If Type = "O" Then
-                    hvtstr.AppendLine("        <th>Consulting Date</th>")
+                    strHtml.AppendLine("        <th>Consulting Date</th>")
                 ElseIf Type = "I" Then
-                    hvtstr.AppendLine("        <th>Admitted Date</th>")
-                    hvtstr.AppendLine("        <th>Discharge Date</th>")
+                    strHtml.AppendLine("        <th>Admitted Date</th>")
+                    strHtml.AppendLine("        <th>Discharge Date</th>")
                 End If
 
-                hvtstr.AppendLine("        <th>Status</th>")
+                strHtml.AppendLine("        <th>Status</th>")
 
-                hvtstr.AppendLine("        <th width='5%'>&nbsp;</th>")
-                hvtstr.AppendLine("        <th>Close</th>")
-                hvtstr.AppendLine("        <th>&nbsp;</th>")
-                hvtstr.AppendLine("      </tr>")
-                hvtstr.AppendLine("     </thead>")
-                hvtstr.AppendLine("     <tbody >")
+                strHtml.AppendLine("        <th width='5%'>&nbsp;</th>")
+                strHtml.AppendLine("        <th>Close</th>")
+                strHtml.AppendLine("        <th>&nbsp;</th>")
+                strHtml.AppendLine("      </tr>")
+                strHtml.AppendLine("     </thead>")
+                strHtml.AppendLine("     <tbody >")
                 ' iCount is both the row serial number and the test for an empty result.
                 iCount = 0
 
                 For Each drow As DataRow In dtFeedbacks.Rows
 
                     iCount = iCount + 1
-                    hvtstr.AppendLine("<tr>")
-                    hvtstr.AppendLine("<td>" & iCount & "</td>")
-                    hvtstr.AppendLine("<td>" & HtmlText(drow("fb_PtNo")) & "</td>")
-                    hvtstr.AppendLine("<td style='font-weight:bold;vertical-align:middle;' class='PInfoTd' valign='middle'>")
+                    strHtml.AppendLine("<tr>")
+                    strHtml.AppendLine("<td>" & iCount & "</td>")
+                    strHtml.AppendLine("<td>" & HtmlText(drow("fb_PtNo")) & "</td>")
+                    strHtml.AppendLine("<td style='font-weight:bold;vertical-align:middle;' class='PInfoTd' valign='middle'>")
                     If IsDBNull(drow("PATIENTPHOTO")) = True Then
-                        hvtstr.AppendLine("<img src='../img/nophoto.png' style='width:20px;' id='imgPatient'/>")
+                        strHtml.AppendLine("<img src='../img/nophoto.png' style='width:20px;' id='imgPatient'/>")
                     Else
                         ' The whole photo URL, built as settings path plus "/PatientPhoto/" plus
                         ' the file name, is attribute-encoded together.
-                        hvtstr.AppendLine("<img src='" & HttpUtility.HtmlAttributeEncode(objSettingDto.WebImagePath & "/PatientPhoto/" & drow("PATIENTPHOTO")) & "' style='width:20px;vertical-align: bottom;' id='imgPatient'/>")
+                        strHtml.AppendLine("<img src='" & HttpUtility.HtmlAttributeEncode(objSettingDto.WebImagePath & "/PatientPhoto/" & drow("PATIENTPHOTO")) & "' style='width:20px;vertical-align: bottom;' id='imgPatient'/>")
                     End If
                     ' Dots are stripped from the alias before one ". " is appended, so "Mr." shows
                     ' as "Mr. " and not "Mr.. ".
-                    hvtstr.AppendLine(HttpUtility.HtmlEncode(drow("fb_AliasName").ToString.Replace(".", "")) & ". " & HtmlText(drow("fb_PtName")) & "</td>")
+                    strHtml.AppendLine(HttpUtility.HtmlEncode(drow("fb_AliasName").ToString.Replace(".", "")) & ". " & HtmlText(drow("fb_PtName")) & "</td>")
                     Dim strAge As String = ""
                     If IsDBNull(drow("YearAge")) = False Then
                         ' Each age part is shown only when it is above zero. For example, 0 years,
@@ -141,62 +140,60 @@ Partial Public Class PFAjaxRequest
                             strAge = strAge & "<span style='color:orangered;'>" & drow("DayAge") & "</span>" & "D"
                         End If
                     End If
-                    hvtstr.AppendLine("<td>" & strAge & " / " & GetGender(drow("Sex")) & "</td>")
+                    strHtml.AppendLine("<td>" & strAge & " / " & GetGender(drow("Sex")) & "</td>")
 
-                    hvtstr.AppendLine("<td>" & HtmlText(drow("fb_Type")) & "</td>")
+                    strHtml.AppendLine("<td>" & HtmlText(drow("fb_Type")) & "</td>")
                     If Type = "I" Then
-                        hvtstr.AppendLine("<td>" & HtmlText(drow("fb_IpNo")) & "</td>")
+                        strHtml.AppendLine("<td>" & HtmlText(drow("fb_IpNo")) & "</td>")
                     End If
-                    hvtstr.AppendLine("<td></td>")
-                    hvtstr.AppendLine("<td>" & HtmlText(drow("fb_editDate")) & "</td>")
+                    strHtml.AppendLine("<td></td>")
+                    strHtml.AppendLine("<td>" & HtmlText(drow("fb_editDate")) & "</td>")
                     If Type = "O" Then
-                        hvtstr.AppendLine("<td>" & HtmlText(drow("consultOrDischDate")) & "</td>")
+                        strHtml.AppendLine("<td>" & HtmlText(drow("consultOrDischDate")) & "</td>")
                     ElseIf Type = "I" Then
-                        hvtstr.AppendLine("<td>" & HtmlText(drow("fb_AdmnDate")) & "</td>")
-                        hvtstr.AppendLine("<td>" & HtmlText(drow("fb_DiscDate")) & "</td>")
+                        strHtml.AppendLine("<td>" & HtmlText(drow("fb_AdmnDate")) & "</td>")
+                        strHtml.AppendLine("<td>" & HtmlText(drow("fb_DiscDate")) & "</td>")
                     End If
-                    strStatusTmp = ""
                     ' The checks run in order, and the first match wins. A row with fb_PendStatus
                     ' "Y" shows Pending whatever its action or cancel status.
                     If drow("fb_PendStatus") = "Y" Then
-                        hvtstr.AppendLine("<td><div class='Completed RowLegend'>Pending</div></td>")
+                        strHtml.AppendLine("<td><div class='Completed RowLegend'>Pending</div></td>")
                     ElseIf drow("fb_ActionStatus") = "N" Then
-                        hvtstr.AppendLine("<td><div class='Reserved RowLegend'>Unverified</div></td>")
+                        strHtml.AppendLine("<td><div class='Reserved RowLegend'>Unverified</div></td>")
                     ElseIf drow("fb_ActionStatus") = "Y" Then
-                        hvtstr.AppendLine("<td><div class='Arrived RowLegend'>Verified</div></td>")
+                        strHtml.AppendLine("<td><div class='Arrived RowLegend'>Verified</div></td>")
                     ElseIf drow("fb_CancStatus") = "Y" Then
-                        hvtstr.AppendLine("<td><div class='Consulted RowLegend'>Cancelled</div></td>")
+                        strHtml.AppendLine("<td><div class='Consulted RowLegend'>Cancelled</div></td>")
                     End If
-                    hvtstr.AppendLine("<td></td>")
-                    hvtstr.AppendLine("<td>  <input id='chkTick' class='chk' type='checkbox' style='border-left: 3px solid #F00; !important' /></td>")
+                    strHtml.AppendLine("<td></td>")
+                    strHtml.AppendLine("<td>  <input id='chkTick' class='chk' type='checkbox' style='border-left: 3px solid #F00; !important' /></td>")
 
                     ' Each row's hidden field carries its fb_pfbSlNo alongside the row's checkbox.
-                    hvtstr.AppendLine("<td>   <input type ='hidden' id='hdnPfbSlNo' value='" & HttpUtility.HtmlAttributeEncode(String.Empty & drow("fb_pfbSlNo")) & "' /></td>")
-                    strStatusTmp = ""
-                    hvtstr.AppendLine("</tr>")
+                    strHtml.AppendLine("<td>   <input type ='hidden' id='hdnPfbSlNo' value='" & HttpUtility.HtmlAttributeEncode(String.Empty & drow("fb_pfbSlNo")) & "' /></td>")
+                    strHtml.AppendLine("</tr>")
                 Next
                 ' Colspans match the header count: Out-Patient has 12 columns, and In-Patient adds
                 ' IP No and splits the date into Admitted and Discharge, giving 14. Change these
                 ' if a header column is added or removed.
                 If iCount = 0 Then
-                    hvtstr.AppendLine("<tr>")
+                    strHtml.AppendLine("<tr>")
                     If Type = "O" Then
-                        hvtstr.AppendLine("<td colspan='12' style='text-align:center'>No Feedbacks !</td>")
+                        strHtml.AppendLine("<td colspan='12' style='text-align:center'>No Feedbacks !</td>")
                     ElseIf Type = "I" Then
-                        hvtstr.AppendLine("<td colspan='14' style='text-align:center'>No Feedbacks !</td>")
+                        strHtml.AppendLine("<td colspan='14' style='text-align:center'>No Feedbacks !</td>")
                     End If
 
-                    hvtstr.AppendLine("</tr>")
+                    strHtml.AppendLine("</tr>")
                 End If
-                hvtstr.AppendLine("        </tbody></table>")
-                hvtstr.AppendLine("    </div>")
-                hvtstr.AppendLine(" </div>")
+                strHtml.AppendLine("        </tbody></table>")
+                strHtml.AppendLine("    </div>")
+                strHtml.AppendLine(" </div>")
                 ' The markup is written straight to the response. On an exception nothing is
                 ' written and only the log entry remains.
-                Me.Response.Write(hvtstr.ToString())
+                Me.Response.Write(strHtml.ToString())
             Catch ex As Exception
-                Dim objUserLogBLL As New GenFunction
-                objUserLogBLL.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod.Name & " , " & _
+                Dim objGenLog As New GenFunction
+                objGenLog.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod.Name & " , " & _
                                             "Exception: " & ex.Message & " " & _
                                             "Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
             End Try
