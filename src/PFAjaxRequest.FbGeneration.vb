@@ -19,11 +19,11 @@ Partial Class PFAjaxRequest
     Private Sub FB_GetPatientsForFbGeneration(ByVal FromDate As String, ByVal Type As String)
         Dim GN As New GenFunction()
         Dim dstResults As New DataTable()
-        Dim dstResults2 As New DataTable()
-        Dim dstResults1 As New DataTable()
-        Dim IPBLL As New PatientFeedBackBLL
+        Dim dtInPatients As New DataTable()
+        Dim dtOutPatients As New DataTable()
+        Dim FeedBackBLL As New PatientFeedBackBLL
         Dim OPBLL As New OutPatientBLL()
-        Dim ApointmentBLL As New AppointmentBLL()
+        Dim AppointmentBLL As New AppointmentBLL()
         Dim InpatBLL As New InPatientBLL()
         Dim strBResult As New StringBuilder()
         Dim vdate As Date
@@ -35,7 +35,7 @@ Partial Class PFAjaxRequest
         Dim HospitalSettings As New HospitalSettingsDto()
         Dim InvestBLL As New InvestigationBLL()
         Dim DoctorBLL As New DoctorBLL()
-        Dim Fsorttext As String = ""
+        Dim strDataAttributes As String = ""
         Count = 0
         Try
             ' An empty or unparseable FromDate falls back to today rather than failing. The string
@@ -56,7 +56,7 @@ Partial Class PFAjaxRequest
                     ' 'dd/MM/yyyy'. TRUNC drops the time of admission, so anyone admitted at any
                     ' hour of vdate is listed, along with everyone admitted earlier and not yet
                     ' discharged.
-                    dstResults2 = IPBLL.GetInPatientListFrontDesk(FromDate, "AND TRUNC(IPADMISS.IPD_DATE) <= TO_DATE ('" & vdate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',  'dd/MM/yyyy') AND IPADMISS.IPD_DISC is null AND IPADMISS.IPC_STATUS is null")
+                    dtInPatients = FeedBackBLL.GetInPatientListFrontDesk(FromDate, "AND TRUNC(IPADMISS.IPD_DATE) <= TO_DATE ('" & vdate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',  'dd/MM/yyyy') AND IPADMISS.IPD_DISC is null AND IPADMISS.IPC_STATUS is null")
                     strBResult.AppendLine("<div id='DivDashBoardOP' class='LGShadow' style='height: 408px;width:100%;'>")
                     strBResult.AppendLine("   <h1>In Patients List</h1>")
                     strBResult.AppendLine("   	<div id='DivOutPatListPending' style='height:362px'>")
@@ -86,7 +86,7 @@ Partial Class PFAjaxRequest
 
                     ' Select() with no filter returns every row the query produced. Count drives
                     ' both the serial number column and the empty-table row.
-                    For Each dr In dstResults2.Select()
+                    For Each dr In dtInPatients.Select()
                         Count = Count + 1
 
                         strBResult.AppendLine("<tr>")
@@ -126,11 +126,11 @@ Partial Class PFAjaxRequest
                         strBResult.AppendLine("<td>" & HtmlText(dr("BedNo")) & "</td>")
                         strBResult.AppendLine("<td>" & HtmlText(dr("RoomType")) & "</td>")
                         strBResult.AppendLine("<td id='admit_Date'>" & HtmlText(dr("AdmitDate")) & "</td>")
-                        Fsorttext = ""
+                        strDataAttributes = ""
                         strBResult.AppendLine("<td></td>")
                         strBResult.AppendLine("<td style='text-align: center;'>" & HtmlText(dr("count")) & "</td>")
-                        Fsorttext = Fsorttext & "data-ptno='" & dr("PTC_MOBILE") & "' "
-                        Fsorttext = ""
+                        strDataAttributes = strDataAttributes & "data-ptno='" & dr("PTC_MOBILE") & "' "
+                        strDataAttributes = ""
                         strBResult.AppendLine("</tr>")
                     Next
                     ' When no rows were written, a single placeholder row keeps the table body
@@ -152,7 +152,7 @@ Partial Class PFAjaxRequest
                     ' The requested discharge must be dated on vdate itself, not on or before it.
                     ' The day's time part is again removed with TRUNC, so a request at any hour of
                     ' that day matches.
-                    dstResults2 = IPBLL.GetInPatientListFrontDesk(FromDate, "AND  IPADMISS.IPC_DICREQSTATUS ='Y' AND IPADMISS.IP_NO in (SELECT IP_NO FROM DISREQUESTDETL WHERE TRUNC(DISREQUESTDETL.REQ_DATE) =TO_DATE ('" & vdate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',  'dd/MM/yyyy')) ")
+                    dtInPatients = FeedBackBLL.GetInPatientListFrontDesk(FromDate, "AND  IPADMISS.IPC_DICREQSTATUS ='Y' AND IPADMISS.IP_NO in (SELECT IP_NO FROM DISREQUESTDETL WHERE TRUNC(DISREQUESTDETL.REQ_DATE) =TO_DATE ('" & vdate.ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture) & "',  'dd/MM/yyyy')) ")
                     strBResult.AppendLine("<div id='DivDashBoardOP' class='LGShadow' style='height: 408px;width:100%;'>")
                     strBResult.AppendLine("   <h1>Discharge Requested In Patients List</h1>")
                     strBResult.AppendLine("   	<div id='DivOutPatListPending' style='height:362px'>")
@@ -180,7 +180,7 @@ Partial Class PFAjaxRequest
                     strBResult.AppendLine("     <tbody >")
                     Count = 0
 
-                    For Each dr In dstResults2.Select()
+                    For Each dr In dtInPatients.Select()
                         Count = Count + 1
 
                         strBResult.AppendLine("<tr>")
@@ -213,14 +213,13 @@ Partial Class PFAjaxRequest
                         strBResult.AppendLine("<td>" & HtmlText(dr("BedNo")) & "</td>")
                         strBResult.AppendLine("<td>" & HtmlText(dr("RoomType")) & "</td>")
                         strBResult.AppendLine("<td>" & HtmlText(dr("AdmitDate")) & "</td>")
-                        Fsorttext = ""
+                        strDataAttributes = ""
                         strBResult.AppendLine("<td></td>")
-                        Dim textVal = ""
                         strBResult.AppendLine("<td style='text-align: center;'>" & HtmlText(dr("count")) & "</td>")
 
-                        Fsorttext = Fsorttext & "data-ptno='" & dr("PTC_MOBILE") & "' "
+                        strDataAttributes = strDataAttributes & "data-ptno='" & dr("PTC_MOBILE") & "' "
 
-                        Fsorttext = ""
+                        strDataAttributes = ""
                         strBResult.AppendLine("</tr>")
 
                     Next
@@ -238,7 +237,7 @@ Partial Class PFAjaxRequest
                     ' This list ignores FromDate and vdate. It always shows visits dated on the
                     ' database server's current day (sysdate), which can differ from the web
                     ' server's Date.Today near midnight or across time zones.
-                    dstResults1 = IPBLL.GetOutPatientList(" AND TRUNC(visitdetl.vsd_date) = trunc(sysdate)", "")
+                    dtOutPatients = FeedBackBLL.GetOutPatientList(" AND TRUNC(visitdetl.vsd_date) = trunc(sysdate)", "")
 
                     strBResult.AppendLine(" <div id='DivDashBoardApp' class='LGShadow' style='height: 408px;width:100%;'>")
                     strBResult.AppendLine("    <h1>Out Patients List</h1>")
@@ -275,7 +274,7 @@ Partial Class PFAjaxRequest
                     ' Only visits in these five statuses are listed. Every other visit of the day
                     ' is left out and does not count towards the serial number or the empty-table
                     ' check.
-                    For Each dr In dstResults1.Select("VSC_STATUS in ('V','A','P','C','O')")
+                    For Each dr In dtOutPatients.Select("VSC_STATUS in ('V','A','P','C','O')")
                         Count = Count + 1
 
                         strBResult.AppendLine("<tr>")
@@ -326,7 +325,7 @@ Partial Class PFAjaxRequest
                             strBResult.AppendLine("<td>" & HtmlText(dr("vsn_token")) & "</td>")
                         End If
                         strBResult.AppendLine("<td>" & HtmlText(dr("VISIT")) & "</td>")
-                        Fsorttext = ""
+                        strDataAttributes = ""
                         ' V and P are both shown as Arrived. The CSS class on each legend div is
                         ' what colours the status.
                         Select Case dr("VSC_STATUS")
@@ -345,15 +344,15 @@ Partial Class PFAjaxRequest
                         strBResult.AppendLine("<td></td>")
                         strBResult.AppendLine("<td style='text-align: center;'>" & HtmlText(dr("count")) & "</td>")
 
-                        Fsorttext = "data-visitno='" & dr("vsc_slno") & "' "
-                        Fsorttext = Fsorttext & "data-ptno='" & dr("PT_NO") & "' "
+                        strDataAttributes = "data-visitno='" & dr("vsc_slno") & "' "
+                        strDataAttributes = strDataAttributes & "data-ptno='" & dr("PT_NO") & "' "
                         If Not IsDBNull(dr("VSD_DATE")) Then
-                            Fsorttext = Fsorttext & "data-visitdate='" & dr("VSD_DATE") & "' "
+                            strDataAttributes = strDataAttributes & "data-visitdate='" & dr("VSD_DATE") & "' "
                         End If
                         If Not IsDBNull(dr("VSC_STATUS")) Then
-                            Fsorttext = Fsorttext & "data-visitstatus='" & dr("VSC_STATUS") & "'"
+                            strDataAttributes = strDataAttributes & "data-visitstatus='" & dr("VSC_STATUS") & "'"
                         End If
-                        Fsorttext = ""
+                        strDataAttributes = ""
                         strBResult.AppendLine("</tr>")
 
                     Next
