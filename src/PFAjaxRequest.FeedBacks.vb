@@ -127,7 +127,7 @@ Partial Public Class PFAjaxRequest
             Dim NonDischarge As Integer
             Dim Age As String
             Dim Temptitle As String
-            Dim FeedStatus As String
+            Dim DataAttributes As String
 
             dtAdmitted = New DataTable
             NonDischarge = 0
@@ -148,7 +148,7 @@ NonDisc:
 
                 sb.AppendLine("<td>" & count & "</td>")
                 sb.AppendLine("<td style='white-space:initial;'>" & HtmlText(drFeed("fb_PtNo")) & "</td>")
-                FeedStatus = ""
+                DataAttributes = ""
 
                 sb.AppendLine("<td style='font-weight:bold;vertical-align:middle;white-space:initial;' class='PInfoTd' valign='middle'>")
                 If IsDBNull(drFeed("PATIENTPHOTO")) Then
@@ -200,7 +200,7 @@ NonDisc:
                 sb.AppendLine("<td style='width:5px;white-space:initial;'></td>")
                 sb.AppendLine("<td style='white-space:initial;'>" & HtmlText(drFeed("consultOrDischDate")) & "</td>")
                 sb.AppendLine("<td>&nbsp;&nbsp;</td>")
-                FeedStatus = ""
+                DataAttributes = ""
                 If Type = "I" Then
 
                     sb.AppendLine("<td  style='white-space:initial;'>" & HtmlText(drFeed("fb_DiscDate")) & "</td>")
@@ -233,16 +233,16 @@ NonDisc:
                 Else
                     sb.AppendLine("<td style='white-space:initial;'><div class='Completed RowLegend'>Pending</div></td>")
                 End If
-                FeedStatus = ""
+                DataAttributes = ""
                 ' The hidden PLink image carries the row keys as data- attributes. The pending
                 ' table also sends data-editDate, which the verification table omits.
-                FeedStatus = FeedStatus & "data-ipno='" & HtmlText(drFeed("fb_IpNo")) & "' "
-                FeedStatus = FeedStatus & "data-ptno='" & HtmlText(drFeed("fb_PtNo")) & "' "
-                FeedStatus = FeedStatus & "data-formno='" & HtmlText(drFeed("fb_formSlNo")) & "' "
-                FeedStatus = FeedStatus & "data-fbslno='" & HtmlText(drFeed("fb_pfbSlNo")) & "' "
-                FeedStatus = FeedStatus & "data-fbDate='" & HtmlText(drFeed("consultOrDischDate")) & "' "
-                FeedStatus = FeedStatus & "data-editDate='" & HtmlText(drFeed("fb_editDate")) & "' "
-                sb.AppendLine("<td style='white-space:initial;'><img src='../Img/Clear.png' style='display:none' class='PLink' " & FeedStatus & " title='Cancel Patient Feedback'></td>")
+                DataAttributes = DataAttributes & "data-ipno='" & HtmlText(drFeed("fb_IpNo")) & "' "
+                DataAttributes = DataAttributes & "data-ptno='" & HtmlText(drFeed("fb_PtNo")) & "' "
+                DataAttributes = DataAttributes & "data-formno='" & HtmlText(drFeed("fb_formSlNo")) & "' "
+                DataAttributes = DataAttributes & "data-fbslno='" & HtmlText(drFeed("fb_pfbSlNo")) & "' "
+                DataAttributes = DataAttributes & "data-fbDate='" & HtmlText(drFeed("consultOrDischDate")) & "' "
+                DataAttributes = DataAttributes & "data-editDate='" & HtmlText(drFeed("fb_editDate")) & "' "
+                sb.AppendLine("<td style='white-space:initial;'><img src='../Img/Clear.png' style='display:none' class='PLink' " & DataAttributes & " title='Cancel Patient Feedback'></td>")
                 ' Attach is offered only on rows that are neither closed nor cancelled and where
                 ' the user has rights.
                 If drFeed("fb_ClosedStatus") = "Y" Or drFeed("fb_CancStatus") = "Y" Or drFeed("rights") = "false" Then
@@ -259,7 +259,7 @@ NonDisc:
                 Else
                     sb.AppendLine("<td><img src='../Img/Approved.png' id='Revert'  class='NewButton'  title='Revert Patient Feedback'><input type ='hidden' id='hdnPfbSlNo' value='" & HtmlText(drFeed("fb_pfbSlNo")) & "' /></td>")
                 End If
-                FeedStatus = ""
+                DataAttributes = ""
                 sb.AppendLine("</tr>")
             Next
             ' NonDischarge is set to 1 before the jump, so the re-entry happens at most once.
@@ -354,7 +354,7 @@ NonDischarged:
             ' This table takes every row whose fb_PendStatus is "N", whatever its rights. Rows
             ' without rights still show, but without the attach and cancel/revert icons.
             For Each drFeeds As DataRow In dtDischarged.Rows
-                FeedStatus = ""
+                DataAttributes = ""
 
                 If drFeeds("fb_PendStatus") = "N" Then
                     count = count + 1
@@ -412,7 +412,7 @@ NonDischarged:
                     sb.AppendLine("        <td style=''>&nbsp</td>")
                     sb.AppendLine("<td style= ''> " & HtmlText(drFeeds("feedbackDAte")) & "</td>")
                     sb.AppendLine("        <td style=''>&nbsp</td>")
-                    FeedStatus = ""
+                    DataAttributes = ""
                     If Type = "I" Then
                         sb.AppendLine("<td style=''>" & HtmlText(drFeeds("fb_DiscDate")) & "</td>")
                     Else
@@ -448,13 +448,13 @@ NonDischarged:
                     End If
                     sb.AppendLine("        <td style=''>&nbsp</td>")
 
-                    FeedStatus = ""
-                    FeedStatus = FeedStatus & "data-ipno='" & HtmlText(drFeeds("fb_IpNo")) & "' "
-                    FeedStatus = FeedStatus & "data-ptno='" & HtmlText(drFeeds("fb_PtNo")) & "' "
-                    FeedStatus = FeedStatus & "data-formno='" & HtmlText(drFeeds("fb_formSlNo")) & "' "
-                    FeedStatus = FeedStatus & "data-fbslno='" & HtmlText(drFeeds("fb_pfbSlNo")) & "' "
-                    FeedStatus = FeedStatus & "data-fbDate='" & HtmlText(drFeeds("consultOrDischDate")) & "' "
-                    sb.AppendLine("<td style='white-space:initial;width:2%;'><img src='../Img/Clear.png' style='display:none' class='PLink' " & FeedStatus & " title='Cancel Patient Feedback'></td>")
+                    DataAttributes = ""
+                    DataAttributes = DataAttributes & "data-ipno='" & HtmlText(drFeeds("fb_IpNo")) & "' "
+                    DataAttributes = DataAttributes & "data-ptno='" & HtmlText(drFeeds("fb_PtNo")) & "' "
+                    DataAttributes = DataAttributes & "data-formno='" & HtmlText(drFeeds("fb_formSlNo")) & "' "
+                    DataAttributes = DataAttributes & "data-fbslno='" & HtmlText(drFeeds("fb_pfbSlNo")) & "' "
+                    DataAttributes = DataAttributes & "data-fbDate='" & HtmlText(drFeeds("consultOrDischDate")) & "' "
+                    sb.AppendLine("<td style='white-space:initial;width:2%;'><img src='../Img/Clear.png' style='display:none' class='PLink' " & DataAttributes & " title='Cancel Patient Feedback'></td>")
                     If drFeeds("fb_ClosedStatus") = "Y" Or drFeeds("fb_CancStatus") = "Y" Or drFeeds("rights") = "false" Then
                         sb.AppendLine("<td style='width:5%;'></td>")
                     Else
@@ -471,7 +471,7 @@ NonDischarged:
                     Else
                         sb.AppendLine("<td style=''><img src='../Img/Approved.png' id='Revert'  class='NewButton'  title='Revert Patient Feedback'><input type ='hidden' id='hdnPfbSlNo' value='" & HtmlText(drFeeds("fb_pfbSlNo")) & "' /></td>")
                     End If
-                    FeedStatus = ""
+                    DataAttributes = ""
                     sb.AppendLine("</tr>")
                 End If
 
@@ -503,7 +503,6 @@ NonDischarged:
             Dim OldNonDisc As DataTable
             dtSummary = New DataTable
 
-            Dim count_All As Integer = 0
             ' Summary counts do not follow the Status argument. They always query "" for the
             ' verification side and "PAll" for the pending side, each with a non-discharged
             ' counterpart.
@@ -626,9 +625,8 @@ NonDischarged:
             End If
 
 
-            count_All = MainTotal
             sb.AppendLine("     <div class='SummaryMain'>                                        ")
-            sb.AppendLine("     " & vbTab & "<div class='SummaryCount'>" & count_All + tempNONDisc & "</div>")
+            sb.AppendLine("     " & vbTab & "<div class='SummaryCount'>" & MainTotal + tempNONDisc & "</div>")
             sb.AppendLine("         <div class='SummaryNote'><b class='DocName'>Total Feedbacks</b></div> ")
             sb.AppendLine("     </div>")
             sb.AppendLine(" </div> ")
