@@ -132,10 +132,10 @@ Partial Public Class PFAjaxRequest
             oStringBuilder.AppendLine("</div>")
             Response.Write(oStringBuilder.ToString)
         Catch ex As Exception
-            Dim bError As New GenFunction
+            Dim oErrorLog As New GenFunction
             ' The exception is logged and not rethrown, so the caller gets an empty response
             ' rather than an error.
-            bError.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
+            oErrorLog.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , Exception: " & ex.Message & " Exception Path : " & System.Web.HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
     End Sub
 
